@@ -87,7 +87,7 @@ Friend NotInheritable Class MainForm
                 ' ended, is the one left on screen.
                 TimerRefresh.Enabled = False
                 DrawChart(_chartBitmap, MainChart.Height, MainChart.Width)
-                MainChart.Image = _chartBitmap
+                MainChart.Image = New Bitmap(_chartBitmap)
 
                 BtnStop.Enabled = False
                 BtnStart.Enabled = True
@@ -838,7 +838,7 @@ Friend NotInheritable Class MainForm
     Private Sub TimerRefresh_Tick(ByVal sender As Object, ByVal e As EventArgs) _
         Handles TimerRefresh.Tick
         DrawChart(_chartBitmap, MainChart.Height, MainChart.Width)
-        MainChart.Image = _chartBitmap
+        MainChart.Image = New Bitmap(_chartBitmap)
     End Sub
 
     Private Sub BtnStop_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnStop.Click
@@ -867,7 +867,7 @@ Friend NotInheritable Class MainForm
         Me.Enabled = False
 
         DrawChart(_chartBitmap, MainChart.Height, MainChart.Width)
-        MainChart.Image = _chartBitmap
+        MainChart.Image = New Bitmap(_chartBitmap)
     End Sub
 
     Private Sub TimerLoad_Tick(ByVal sender As Object, _
@@ -978,7 +978,7 @@ Friend NotInheritable Class MainForm
     Private Sub MainForm_Resize(ByVal sender As Object, _
         ByVal e As EventArgs) Handles Me.Resize
         DrawChart(_chartBitmap, MainChart.Height, MainChart.Width)
-        MainChart.Image = _chartBitmap
+        MainChart.Image = New Bitmap(_chartBitmap)
     End Sub
 
     Private Sub BtnHome_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnHome.Click

@@ -2,10 +2,10 @@ Friend Module Startup
 
    <STAThread()> _
    Public Sub Main()
-      Dim appTitle As String = StringTable.pp(-1594166669)
+      Dim appTitle As String = StringTable.GetString(-1594166669)
       Application.EnableVisualStyles()
 
-      ReportSettings.hm(StringTable.pp(-1594166682))
+      ReportSettings.hm(StringTable.GetString(-1594166682))
       ReportSettings.ho(CStr(3))
       Dim buildNumber As Integer = AppInfo.aih()
       ReportSettings.hg(buildNumber.ToString())

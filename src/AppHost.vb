@@ -1,0 +1,24 @@
+''' <summary>
+''' The program's forms: the default instances of My.Forms.
+''' </summary>
+Friend NotInheritable Class AppHost
+
+   Private Shared host As New AppHost
+
+   Friend Shared Function agw() As AppHost
+      Return host
+   End Function
+
+   Friend Function ahe() As ErrorReportForm
+      Return My.Forms.ErrorReportForm
+   End Function
+
+   Friend Function ahf() As MainForm
+      Return My.Forms.MainForm
+   End Function
+
+   Friend Function ahg() As SplashForm
+      Return My.Forms.SplashForm
+   End Function
+
+End Class

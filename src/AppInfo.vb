@@ -1,0 +1,10 @@
+Friend Module AppInfo
+
+   ''' <summary>
+   ''' The build number of the program's assembly version.
+   ''' </summary>
+   Friend Function aih() As Integer
+      Return Reflection.Assembly.GetExecutingAssembly().GetName().Version.Build
+   End Function
+
+End Module

@@ -1,0 +1,17 @@
+''' <summary>
+''' A volume, \\.\X:. It has no IDENTIFY block: its flags are clear and its length is the volume's.
+''' The constructor throws when the volume is not there.
+''' </summary>
+Friend NotInheritable Class DiskProbe
+   Inherits AppServices.DiskItem
+
+   Friend Sub New(ByVal driveLetter As String)
+      [to] = "\\.\" & driveLetter & ":"
+      Open()
+
+      tw = tt.Length
+      ym = tw
+      rc = driveLetter & ": (" & [to]
+   End Sub
+
+End Class

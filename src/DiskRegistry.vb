@@ -1,0 +1,31 @@
+Friend Module DiskRegistry
+
+   Friend ail As New List(Of DiskRecord)
+   Private scanned As Boolean = False
+
+   ''' <summary>
+   ''' Scans \\.\PhysicalDrive0 to 15; a disk that is not there is skipped. Without force, a scan
+   ''' already made is kept.
+   ''' </summary>
+   Friend Sub aim(ByVal force As Boolean)
+      If scanned And force = False Then
+         Exit Sub
+      End If
+
+      For Each record As DiskRecord In ail
+         record.Dispose()
+      Next
+
+      Dim found As New List(Of DiskRecord)
+      For index As Integer = 0 To 15
+         Try
+            found.Add(New DiskRecord(index))
+         Catch
+         End Try
+      Next
+
+      ail = found
+      scanned = True
+   End Sub
+
+End Module

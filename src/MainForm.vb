@@ -70,6 +70,9 @@ Friend NotInheritable Class MainForm
                 BtnStart.Enabled = False
                 BtnClipboard.Enabled = False
                 BtnPrint.Enabled = False
+                ' The drop-down that raised this click still holds the mouse under Mono; released
+                ' so that Stop can be clicked during the wait.
+                BtnStart.DropDown.Capture = False
 
                 ' Stays in the handler until the worker thread ends, polling every 50 ms. The stop
                 ' flag set by BtnStop_Click or FormClosing is checked here.
@@ -81,7 +84,7 @@ Friend NotInheritable Class MainForm
                         worker.Abort()
                         _stopRequested = False
                     End If
-                Loop Until (worker.ThreadState = System.Threading.ThreadState.Aborted Or worker.ThreadState = System.Threading.ThreadState.Stopped)
+                Loop Until (worker.ThreadState And (System.Threading.ThreadState.Aborted Or System.Threading.ThreadState.Stopped)) <> 0
 
                 ' The refresh timer is stopped first so this final draw, made after the worker has
                 ' ended, is the one left on screen.

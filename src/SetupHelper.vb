@@ -28,11 +28,16 @@ Friend Module SetupHelper
    End Function
    '-----------------------------
    ''' <summary>
-   ''' Opens address with the system's opener; a failure is shown to the owner.
+   ''' Opens address with the system's opener (xdg-open on Unix, where Mono's shell does not
+   ''' open addresses); a failure is shown to the owner.
    ''' </summary>
    Friend Sub nc(ByVal owner As IWin32Window, ByVal address As String)
       Try
-         Process.Start(address)
+         If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start("xdg-open", address)
+         Else
+            Process.Start(address)
+         End If
       Catch ex As Exception
          MessageBox.Show(owner, ex.Message, address, MessageBoxButtons.OK, MessageBoxIcon.Error)
       End Try

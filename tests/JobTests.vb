@@ -134,7 +134,7 @@ Public Class JobTests
 
    ''' <summary>
    ''' Answers the report dialog when it is shown: sets the send check box and, unless Nothing, the
-   ''' email, then presses OK. A fresh dialog is made for the next report.
+   ''' email, then presses OK.
    ''' </summary>
    Private Shared Sub Answer(ByVal send As Boolean, ByVal email As String)
       Dim dialog As ErrorReportForm = AppHost.agw().ahe()
@@ -142,7 +142,6 @@ Public Class JobTests
       dialog.SendReportCheckBox.Checked = send
       If email IsNot Nothing Then dialog.UserEmailTextBox.Text = email
       dialog.OkButton.PerformClick()
-      dialog.Dispose()
    End Sub
 
 End Class

@@ -3,7 +3,6 @@
 ''' </summary>
 <Flags()> _
 Friend Enum DiskCapabilities
-   None = 0
    Lba48 = 1
    SMART = 2
    TRIM = 4

@@ -22,7 +22,7 @@ Public Class IdentifyRulesTests
       TestDisks.SetWord(block, 83, 0)
       record = Scan(block)
       Assert.Equal(&HFFFFFFFL, record.th)
-      Assert.Equal(DiskCapabilities.None, record.tm)
+      Assert.Equal(CType(0, DiskCapabilities), record.tm)
    End Sub
 
    <Fact>

@@ -145,9 +145,7 @@ Friend NotInheritable Class TestLog
    End Sub
 
    Friend Function Text() As String
-      Using reader As New StreamReader(New FileStream(FilePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite), System.Text.Encoding.Unicode)
-         Return reader.ReadToEnd()
-      End Using
+      Return ProgramProcess.LogText(FilePath)
    End Function
 
    Public Sub Dispose() Implements IDisposable.Dispose

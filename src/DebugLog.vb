@@ -136,7 +136,7 @@ Friend Module DebugLog
             If offset + col >= data.Length Then
                line = line & "   "
             Else
-               line = line & data(offset + col).ToString("00") & " "
+               line = line & data(offset + col).ToString("X2") & " "
             End If
          Next
          line = line & " "
@@ -145,7 +145,7 @@ Friend Module DebugLog
             If offset + col >= data.Length Then
                line = line & "   "
             Else
-               line = line & data(offset + col).ToString("00") & " "
+               line = line & data(offset + col).ToString("X2") & " "
             End If
          Next
          line = line & " "
@@ -180,7 +180,7 @@ Friend Module DebugLog
          result = result & " "
 
          If i1 <= UBound(header) Then
-            result = result & header(i1).ToString("00")
+            result = result & header(i1).ToString("X2")
          Else
             result = result & "--"
          End If

@@ -29,6 +29,9 @@ Module DiskBenchmark
             Try
                 MultiThreadedFiles(i) = CType(StreamOpener.Open(Target.Clone()), AppServices.DiskItem)
             Catch ex As Exception
+                For j As Int32 = 0 To i - 1
+                    MultiThreadedFiles(j).Dispose()
+                Next
                 MessageBox.Show(StringTable.GetString(-1594171100), StringTable.GetString(-1594171112), MessageBoxButtons.OK, MessageBoxIcon.Hand)
                 Return
             End Try

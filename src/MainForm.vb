@@ -214,6 +214,8 @@ Friend NotInheritable Class MainForm
         End If
 
         If recreate Then
+            If _chartGraphics IsNot Nothing Then _chartGraphics.Dispose()
+            If bmp IsNot Nothing Then bmp.Dispose()
             bmp = New Bitmap(chartWidth, chartHeight, _
                 Imaging.PixelFormat.Format24bppRgb)
             _chartGraphics = Graphics.FromImage(bmp)
@@ -259,7 +261,7 @@ Friend NotInheritable Class MainForm
         ' 375.
         If histogram.Count = 20 Then
             Dim totalTime As Double = 0
-            Dim totalCount As Integer = 0
+            Dim totalCount As Double = 0
 
             For k As Integer = 0 To histogram.Count - 1
                 totalTime += histogram.Keys(k) * histogram.Values(k)
@@ -456,10 +458,11 @@ Friend NotInheritable Class MainForm
             Dim savedColor As Color = _textBrush.Color
 
             ' A flag whose bit is clear is drawn grey rather than hidden. The saved colour is put
-            ' back after both rows so each column starts black.
+            ' back after each row so each label starts black.
             If (DiskBenchmark.Target.tm And topCapabilities(k)._capability) = 0 Then _textBrush.Color = Color.FromArgb(180, 180, 180) ' don't show unsupported
             textSize = _chartGraphics.MeasureString(topCapabilities(k)._label, _infoFont, _origin, _typographicFormat)
             _chartGraphics.DrawString(topCapabilities(k)._label, _infoFont, _textBrush, CSng(cellLeft + (cellWidth - textSize.Width) / 2), cellTop - textSize.Height)
+            _textBrush.Color = savedColor
             If (DiskBenchmark.Target.tm And bottomCapabilities(k)._capability) = 0 Then _textBrush.Color = Color.FromArgb(180, 180, 180) ' don't show unsupported
             textSize = _chartGraphics.MeasureString(bottomCapabilities(k)._label, _infoFont, _origin, _typographicFormat)
             _chartGraphics.DrawString(bottomCapabilities(k)._label, _infoFont, _textBrush, CSng(cellLeft + (cellWidth - textSize.Width) / 2), cellTop - textSize.Height + rowHeight)
@@ -833,7 +836,9 @@ Friend NotInheritable Class MainForm
         fittedFont = baseFont
         MeasureMax(g, fittedFont, texts, textHeight, textWidth)
         While (textHeight > maxHeight Or textWidth > maxWidth) AndAlso fittedFont.Size > 5
+            Dim largerFont As Font = fittedFont
             fittedFont = New Font(fittedFont.Name, fittedFont.Size - 1, fittedFont.Style, GraphicsUnit.Pixel)
+            If largerFont IsNot baseFont Then largerFont.Dispose()
             MeasureMax(g, fittedFont, texts, textHeight, textWidth)
         End While
     End Sub

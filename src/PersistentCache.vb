@@ -52,7 +52,7 @@ Friend Module PersistentCache
    Private Sub LoadStore(ByVal scope As CacheScope, ByVal filePath As String)
       Try
          '---Open File
-         Dim formatter As New BinaryFormatter
+         Dim formatter As New BinaryFormatter With {.Binder = New StoreBinder}
          Dim fileStream As New IO.FileStream(filePath, IO.FileMode.Open)
          '------
          Dim memoryStream As New IO.MemoryStream
@@ -100,7 +100,6 @@ Friend Module PersistentCache
          '---Save File
          Dim formatter As New BinaryFormatter
 
-         Dim fileStream As New IO.FileStream(filePath, IO.FileMode.Create)
          Dim memoryStream As New IO.MemoryStream
 
          formatter.Serialize(memoryStream, stores(scope))
@@ -110,12 +109,14 @@ Friend Module PersistentCache
          memoryStream.Read(data, 0, memoryStream.Length)
          '------
          Scramble(data)
-         fileStream.Write(data, 0, data.Length)
-         fileStream.Close()
+         ' Opened only now: a failed serialization leaves the saved file as it was.
+         Using fileStream As New IO.FileStream(filePath, IO.FileMode.Create)
+            fileStream.Write(data, 0, data.Length)
+         End Using
 
          memoryStream.Close()
-      Catch
-
+      Catch ex As Exception
+         DebugLog.LogException(ex)
       End Try
    End Sub
    '-----------------------------
@@ -129,6 +130,24 @@ Friend Module PersistentCache
    Friend Sub FlushStores()
       SaveAllStores()
    End Sub
+   '-----------------------------
+   ''' <summary>
+   ''' Lets a store file name only the types of the store itself, the SortedList and its comparer.
+   ''' Numbers, text, dates and their arrays are read without a type name; any other type stops the
+   ''' load.
+   ''' </summary>
+   Private NotInheritable Class StoreBinder
+      Inherits Runtime.Serialization.SerializationBinder
+
+      Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+         For Each storeType As Type In New Type() {GetType(SortedList), GetType(Comparer), GetType(Globalization.CompareInfo)}
+            If typeName = storeType.FullName And assemblyName = storeType.Assembly.FullName Then
+               Return storeType
+            End If
+         Next
+         Throw New Runtime.Serialization.SerializationException(typeName)
+      End Function
+   End Class
    '-----------------------------
 
 End Module

@@ -47,4 +47,32 @@ Public Class ProgramTests
       Assert.Null(PersistentCache.Get("answer", PersistentCache.CacheScope.UserDefined))
    End Sub
 
+   ''' <summary>
+   ''' A save that cannot serialize a value leaves the saved file as it was; a file that holds a
+   ''' type other than the store's own and plain values is not loaded.
+   ''' </summary>
+   <Fact>
+   Public Sub Store_KeepsItsFileWhenASaveFails_AndLoadsOnlyItsOwnTypes()
+      Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(New TestDisks().Folder, "data"))
+      Dim storePath As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\Rentator.lib"
+      Dim load As MethodInfo = GetType(PersistentCache).GetMethod("LoadStore", BindingFlags.Static Or BindingFlags.NonPublic)
+      Dim scope As PersistentCache.CacheScope = PersistentCache.CacheScope.UserDefined
+      Gui.Run(Sub()
+                 PersistentCache.Set("answer", scope, 42)
+                 PersistentCache.FlushStores()
+                 PersistentCache.Set("value", scope, New Pen(Color.Black))
+                 PersistentCache.FlushStores()
+                 PersistentCache.Set("answer", scope, Nothing)
+                 load.Invoke(Nothing, New Object() {scope, storePath})
+                 Assert.Equal(42, PersistentCache.Get("answer", scope))
+
+                 PersistentCache.Set("value", scope, New Version(1, 2))
+                 PersistentCache.FlushStores()
+                 PersistentCache.Set("answer", scope, Nothing)
+                 PersistentCache.Set("value", scope, Nothing)
+                 load.Invoke(Nothing, New Object() {scope, storePath})
+                 Assert.Null(PersistentCache.Get("answer", scope))
+              End Sub)
+   End Sub
+
 End Class

@@ -5,19 +5,19 @@ Friend NotInheritable Class AppHost
 
    Private Shared host As New AppHost
 
-   Friend Shared Function agw() As AppHost
+   Friend Shared Function Instance() As AppHost
       Return host
    End Function
 
-   Friend Function ahe() As ErrorReportForm
+   Friend Function ErrorReportWindow() As ErrorReportForm
       Return My.Forms.ErrorReportForm
    End Function
 
-   Friend Function ahf() As MainForm
+   Friend Function MainWindow() As MainForm
       Return My.Forms.MainForm
    End Function
 
-   Friend Function ahg() As SplashForm
+   Friend Function SplashWindow() As SplashForm
       Return My.Forms.SplashForm
    End Function
 

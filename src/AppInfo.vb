@@ -3,7 +3,7 @@ Friend Module AppInfo
    ''' <summary>
    ''' The build number of the program's assembly version.
    ''' </summary>
-   Friend Function aih() As Integer
+   Friend Function BuildNumber() As Integer
       Return Reflection.Assembly.GetExecutingAssembly().GetName().Version.Build
    End Function
 

@@ -7,19 +7,19 @@ Friend Module AppServices
    ''' A device opened for reading: a physical disk (DiskRecord) or a volume (DiskProbe).
    ''' </summary>
    Friend Class DiskItem
-      Friend rc As String = String.Empty
-      Friend ym As Long
-      Friend [to] As String = String.Empty
-      Friend tp As String = String.Empty
-      Friend yv As String = String.Empty
-      Friend tw As Long
-      Friend tg As Integer
-      Friend th As Long
-      Friend tm As DiskCapabilities
-      Friend tt As IO.FileStream = Nothing
+      Friend Title As String = String.Empty
+      Friend Capacity As Long
+      Friend DevicePath As String = String.Empty
+      Friend SerialNumber As String = String.Empty
+      Friend Model As String = String.Empty
+      Friend Length As Long
+      Friend Heads As Integer
+      Friend SectorCount As Long
+      Friend Capabilities As DiskCapabilities
+      Friend Handle As IO.FileStream = Nothing
 
       Friend Sub Open()
-         tt = DeviceIo.OpenDevice([to])
+         Handle = DeviceIo.OpenDevice(DevicePath)
 
          SyncLock openItems
             openItems.Add(Me)
@@ -27,7 +27,7 @@ Friend Module AppServices
       End Sub
       '-----------------------------
       Friend Function GetLength() As Long
-         Return tw
+         Return Length
       End Function
       '-----------------------------
       ''' <summary>
@@ -39,23 +39,23 @@ Friend Module AppServices
             buffer = New Byte(count - 1) {}
          End If
 
-         tt.Seek(offset, IO.SeekOrigin.Begin)
-         Dim done As Integer = tt.Read(buffer, 0, count)
+         Handle.Seek(offset, IO.SeekOrigin.Begin)
+         Dim done As Integer = Handle.Read(buffer, 0, count)
          If done <> count Then
-            Throw New IO.IOException(String.Format("Read error on {0} at offset {1}: {2} of {3} bytes read.", [to], offset, done, count))
+            Throw New IO.IOException(String.Format("Read error on {0} at offset {1}: {2} of {3} bytes read.", DevicePath, offset, done, count))
          End If
       End Sub
       '-----------------------------
       Friend Function Clone() As DiskItem
          Dim copy As DiskItem = CType(MemberwiseClone(), DiskItem)
-         copy.tt = Nothing
+         copy.Handle = Nothing
          Return copy
       End Function
       '-----------------------------
       Friend Sub Dispose()
-         If tt Is Nothing = False Then
-            tt.Dispose()
-            tt = Nothing
+         If Handle Is Nothing = False Then
+            Handle.Dispose()
+            Handle = Nothing
          End If
 
          SyncLock openItems
@@ -64,14 +64,14 @@ Friend Module AppServices
       End Sub
    End Class
    '-----------------------------
-   Friend Sub qz()
+   Friend Sub InitializeRandom()
       Random = New Random()
    End Sub
    '-----------------------------
    ''' <summary>
    ''' Closes every device still open.
    ''' </summary>
-   Friend Sub ra()
+   Friend Sub CloseAll()
       Dim items As List(Of DiskItem)
       SyncLock openItems
          items = New List(Of DiskItem)(openItems)

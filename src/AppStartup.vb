@@ -24,7 +24,7 @@ Friend Module AppStartup
 
       '-----
       Try
-         SetupHelper.ne()
+         SetupHelper.InitializeUnits()
       Catch ex As Exception
          DebugLog.LogException(ex)
       End Try
@@ -36,36 +36,36 @@ Friend Module AppStartup
       End Try
       '-----
       Try
-         AppServices.qz()
+         AppServices.InitializeRandom()
       Catch ex As Exception
          DebugLog.LogException(ex)
       End Try
       '-----
       Try
-         ComponentLoader.agk()
+         ComponentLoader.LoadDisks()
       Catch ex As Exception
          DebugLog.LogException(ex)
       End Try
       '-----
       Try
-         Bootstrap.zi()
+         Bootstrap.StartClock()
       Catch ex As Exception
          DebugLog.LogException(ex)
       End Try
       '-----
-      ComponentLoader.agb()
+      ComponentLoader.LogDisks()
       '-----
    End Sub
 
    Friend Sub ShutdownServices()
       Try
-         ComponentLoader.agl()
+         ComponentLoader.CloseDisks()
       Catch ex As Exception
          DebugLog.LogException(ex)
       End Try
       '-----
       Try
-         AppServices.ra()
+         AppServices.CloseAll()
       Catch ex As Exception
          DebugLog.LogException(ex)
       End Try

@@ -3,7 +3,7 @@ Friend Module Bootstrap
    Private frequency As Long
    Private startStamp As Long
 
-   Friend Sub zi()
+   Friend Sub StartClock()
       GetClockFrequency()
       startStamp = Stopwatch.GetTimestamp()
    End Sub
@@ -17,7 +17,7 @@ Friend Module Bootstrap
    End Function
    '-----------------------------
    ''' <summary>
-   ''' Milliseconds since zi, from the high-resolution counter.
+   ''' Milliseconds since StartClock, from the high-resolution counter.
    ''' </summary>
    Friend Function GetTicks() As Double
       Return (Stopwatch.GetTimestamp() - startStamp) * 1000.0 / frequency

@@ -3,17 +3,17 @@ Friend Module ComponentLoader
    ''' <summary>
    ''' Loads the physical disks once at start.
    ''' </summary>
-   Friend Sub agk()
-      DiskRegistry.aim(False)
+   Friend Sub LoadDisks()
+      DiskRegistry.Scan(False)
    End Sub
    '-----------------------------
    ''' <summary>
    ''' Writes the disks loaded to the debug log.
    ''' </summary>
-   Friend Sub agb()
+   Friend Sub LogDisks()
       Dim names As New List(Of String)
-      For Each record As DiskRecord In DiskRegistry.ail
-         names.Add(record.rc & "," & SetupHelper.na(record.ym) & ")")
+      For Each record As DiskRecord In DiskRegistry.Disks
+         names.Add(record.Title & "," & SetupHelper.FormatSize(record.Capacity) & ")")
       Next
 
       DebugLog.LogList(names, "Disks")
@@ -22,8 +22,8 @@ Friend Module ComponentLoader
    ''' <summary>
    ''' Closes the disks at shutdown.
    ''' </summary>
-   Friend Sub agl()
-      For Each record As DiskRecord In DiskRegistry.ail
+   Friend Sub CloseDisks()
+      For Each record As DiskRecord In DiskRegistry.Disks
          record.Dispose()
       Next
    End Sub

@@ -6,12 +6,12 @@ Friend NotInheritable Class DiskProbe
    Inherits AppServices.DiskItem
 
    Friend Sub New(ByVal driveLetter As String)
-      [to] = "\\.\" & driveLetter & ":"
+      DevicePath = "\\.\" & driveLetter & ":"
       Open()
 
-      tw = tt.Length
-      ym = tw
-      rc = driveLetter & ": (" & [to]
+      Length = Handle.Length
+      Capacity = Length
+      Title = driveLetter & ": (" & DevicePath
    End Sub
 
 End Class

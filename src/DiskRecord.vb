@@ -7,40 +7,40 @@ Friend NotInheritable Class DiskRecord
    Private block() As Byte
 
    Friend Sub New(ByVal index As Integer)
-      [to] = "\\.\PhysicalDrive" & index.ToString()
+      DevicePath = "\\.\PhysicalDrive" & index.ToString()
       Open()
 
       Try
-         block = DeviceIo.IdentifyDevice(tt)
+         block = DeviceIo.IdentifyDevice(Handle)
       Catch
          Dispose()
          Throw
       End Try
-      DebugLog.WriteEntry([to] & " " & DebugLog.FormatHeaderBytes(block))
+      DebugLog.WriteEntry(DevicePath & " " & DebugLog.FormatHeaderBytes(block))
       DebugLog.WriteEntry(DebugLog.DumpHex(block))
 
-      tp = ReadText(10, 19)
-      yv = ReadText(27, 46)
-      tg = Word(3)
+      SerialNumber = ReadText(10, 19)
+      Model = ReadText(27, 46)
+      Heads = Word(3)
 
       '(word, bit) of each flag, in the order of DiskCapabilities
       Dim bits(,) As Integer = {{83, 10}, {82, 0}, {169, 0}, {82, 10}, {83, 9}, {83, 3}, _
                                 {83, 1}, {76, 8}, {119, 5}, {83, 11}, {83, 5}, {48, 0}}
       For k As Integer = 0 To bits.GetUpperBound(0)
          If (Word(bits(k, 0)) And (1 << bits(k, 1))) <> 0 Then
-            tm = tm Or CType(1 << k, DiskCapabilities)
+            Capabilities = Capabilities Or CType(1 << k, DiskCapabilities)
          End If
       Next
 
-      If (tm And DiskCapabilities.Lba48) <> 0 Then
-         th = Word(100) Or (Word(101) << 16) Or (Word(102) << 32) Or (Word(103) << 48)
+      If (Capabilities And DiskCapabilities.Lba48) <> 0 Then
+         SectorCount = Word(100) Or (Word(101) << 16) Or (Word(102) << 32) Or (Word(103) << 48)
       Else
-         th = Word(60) Or (Word(61) << 16)
+         SectorCount = Word(60) Or (Word(61) << 16)
       End If
 
-      tw = th * 512
-      ym = tw
-      rc = yv & " (" & [to]
+      Length = SectorCount * 512
+      Capacity = Length
+      Title = Model & " (" & DevicePath
    End Sub
    '-----------------------------
    ''' <summary>

@@ -1,18 +1,18 @@
 Friend Module DiskRegistry
 
-   Friend ail As New List(Of DiskRecord)
+   Friend Disks As New List(Of DiskRecord)
    Private scanned As Boolean = False
 
    ''' <summary>
    ''' Scans \\.\PhysicalDrive0 to 15; a disk that is not there is skipped. Without force, a scan
    ''' already made is kept.
    ''' </summary>
-   Friend Sub aim(ByVal force As Boolean)
+   Friend Sub Scan(ByVal force As Boolean)
       If scanned And force = False Then
          Exit Sub
       End If
 
-      For Each record As DiskRecord In ail
+      For Each record As DiskRecord In Disks
          record.Dispose()
       Next
 
@@ -24,7 +24,7 @@ Friend Module DiskRegistry
          End Try
       Next
 
-      ail = found
+      Disks = found
       scanned = True
    End Sub
 

@@ -11,7 +11,7 @@ Friend NotInheritable Class ErrorReportForm
 
          If UserEmailTextBox.Text = String.Empty Or UserEmailTextBox.Text = "Email address (Optional)" Then
          Else
-            ReportSettings.gg(UserEmailTextBox.Text)
+            ReportSettings.SetEmail(UserEmailTextBox.Text)
          End If
       Else
          Me.DialogResult = Windows.Forms.DialogResult.No
@@ -21,18 +21,18 @@ Friend NotInheritable Class ErrorReportForm
    Private Sub ErrorReportForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
       Me.ErrorIconBox.Image = Drawing.SystemIcons.Error.ToBitmap()
 
-      Me.ErrorMessageBox.Text = ReportSettings.gx()
-      Me.Text = ReportSettings.gr()
+      Me.ErrorMessageBox.Text = ReportSettings.GetErrorMessage()
+      Me.Text = ReportSettings.GetAppName()
       Me.Height = 140
 
-      If ReportSettings.gt() Then
-         Me.SendReportCheckBox.Text = ReportSettings.gp()
+      If ReportSettings.OffersSending() Then
+         Me.SendReportCheckBox.Text = ReportSettings.GetSendText()
          Me.SendReportCheckBox.Visible = True
          Me.Height += 30
 
-         If ReportSettings.gh() Then
+         If ReportSettings.AsksEmail() Then
             Me.Height += 70
-            Me.AskEmailLabel.Text = ReportSettings.gj()
+            Me.AskEmailLabel.Text = ReportSettings.GetEmailText()
             Me.AskEmailLabel.Visible = True
             Me.UserEmailTextBox.Visible = True
          End If

@@ -77,7 +77,7 @@ Friend NotInheritable Class MainForm
                 ' Stays in the handler until the worker thread ends, polling every 50 ms. The stop
                 ' flag set by BtnStop_Click or FormClosing is checked here.
                 Do
-                    SetupHelper.mm()
+                    SetupHelper.DoEvents()
                     Thread.Sleep(50)
 
                     If _stopRequested Then
@@ -108,10 +108,10 @@ Friend NotInheritable Class MainForm
     ''' </summary>
     Private Sub LoadDevices()
         _devices = New List(Of DiskItem)
-        DiskRegistry.aim(True)
-        AppState.ec()
+        DiskRegistry.Scan(True)
+        AppState.HideStatus()
 
-        For Each record As DiskRecord In DiskRegistry.ail
+        For Each record As DiskRecord In DiskRegistry.Disks
             _devices.Add(record)
         Next
 
@@ -119,11 +119,11 @@ Friend NotInheritable Class MainForm
         Dim dummyList As New ListView
         For k As Integer = 0 To _devices.Count - 1
             BtnStart.DropDownItems.Add( _
-                 _devices(k).rc & ","c & SetupHelper.na(_devices(k).ym) & ")", _
+                 _devices(k).Title & ","c & SetupHelper.FormatSize(_devices(k).Capacity) & ")", _
                  Nothing, AddressOf BtnStart_Click)
         Next
 
-        AppState.eb(My.Resources.FindFreeFall, False, False)
+        AppState.ShowStatus(My.Resources.FindFreeFall, False, False)
         Try
             Dim probes As New List(Of DiskProbe)
             ' Tries drive letters C to Z. A letter whose probe cannot be built is skipped.
@@ -131,7 +131,7 @@ Friend NotInheritable Class MainForm
                 Dim driveLetter As String = Chr(k)
                 Try
                     Dim probe As New DiskProbe(driveLetter)
-                    Trace.Assert(Not (probe.tt Is Nothing))
+                    Trace.Assert(Not (probe.Handle Is Nothing))
                     probes.Add(probe)
                 Catch
                 End Try
@@ -148,14 +148,14 @@ Friend NotInheritable Class MainForm
                 For k As Integer = 0 To probes.Count - 1
                     _devices.Add(probes(k))
                     BtnStart.DropDownItems.Add( _
-                         probes(k).rc & ","c & SetupHelper.na(probes(k).ym) & ")", _
+                         probes(k).Title & ","c & SetupHelper.FormatSize(probes(k).Capacity) & ")", _
                          Nothing, AddressOf BtnStart_Click)
                 Next
 
             End If
         Finally
             ' Runs on every exit path, including when probing throws.
-            AppState.ec()
+            AppState.HideStatus()
         End Try
     End Sub
 
@@ -286,8 +286,8 @@ Friend NotInheritable Class MainForm
         Next
 
         ' The axis range comes from the target rather than from the samples, so the x scale stays
-        ' fixed while data fills in. Example: tw 409600 gives 200.
-        maxOffset = DiskBenchmark.Target.tw / 2048
+        ' fixed while data fills in. Example: a Length of 409600 gives 200.
+        maxOffset = DiskBenchmark.Target.Length / 2048
 
         ' Large ranges are divided by 1024, both the keys and the range, and the label switches to
         ' match. Example: 40960 becomes 40.
@@ -337,16 +337,16 @@ Friend NotInheritable Class MainForm
         Dim rowCount As Single = 5
 
         Dim modelText As String = String.Empty
-        If DiskBenchmark.Target.yv <> String.Empty Then
-            modelText = My.Resources.LabelModel & DiskBenchmark.Target.yv
+        If DiskBenchmark.Target.Model <> String.Empty Then
+            modelText = My.Resources.LabelModel & DiskBenchmark.Target.Model
         End If
 
         Dim serialText As String = String.Empty
-        If DiskBenchmark.Target.tp <> String.Empty Then
-            serialText = My.Resources.LabelSerialNo & DiskBenchmark.Target.tp
+        If DiskBenchmark.Target.SerialNumber <> String.Empty Then
+            serialText = My.Resources.LabelSerialNo & DiskBenchmark.Target.SerialNumber
         End If
 
-        Dim infoText As String = String.Format(My.Resources.InfoStringsContent, DiskBenchmark.Target.[to], serialText, modelText)
+        Dim infoText As String = String.Format(My.Resources.InfoStringsContent, DiskBenchmark.Target.DevicePath, serialText, modelText)
         infoText = infoText.Trim
 
         Dim speedText As String = String.Format( _
@@ -365,7 +365,7 @@ Friend NotInheritable Class MainForm
             End SyncLock
         End If
 
-        Dim capacityText As String = String.Format(My.Resources.HeadsLBAstring, DiskBenchmark.Target.tg, DiskBenchmark.Target.th)
+        Dim capacityText As String = String.Format(My.Resources.HeadsLBAstring, DiskBenchmark.Target.Heads, DiskBenchmark.Target.SectorCount)
 
         Dim topCapabilities As New List(Of CapabilityEntry)
         With topCapabilities
@@ -459,11 +459,11 @@ Friend NotInheritable Class MainForm
 
             ' A flag whose bit is clear is drawn grey rather than hidden. The saved colour is put
             ' back after each row so each label starts black.
-            If (DiskBenchmark.Target.tm And topCapabilities(k)._capability) = 0 Then _textBrush.Color = Color.FromArgb(180, 180, 180) ' don't show unsupported
+            If (DiskBenchmark.Target.Capabilities And topCapabilities(k)._capability) = 0 Then _textBrush.Color = Color.FromArgb(180, 180, 180) ' don't show unsupported
             textSize = _chartGraphics.MeasureString(topCapabilities(k)._label, _infoFont, _origin, _typographicFormat)
             _chartGraphics.DrawString(topCapabilities(k)._label, _infoFont, _textBrush, CSng(cellLeft + (cellWidth - textSize.Width) / 2), cellTop - textSize.Height)
             _textBrush.Color = savedColor
-            If (DiskBenchmark.Target.tm And bottomCapabilities(k)._capability) = 0 Then _textBrush.Color = Color.FromArgb(180, 180, 180) ' don't show unsupported
+            If (DiskBenchmark.Target.Capabilities And bottomCapabilities(k)._capability) = 0 Then _textBrush.Color = Color.FromArgb(180, 180, 180) ' don't show unsupported
             textSize = _chartGraphics.MeasureString(bottomCapabilities(k)._label, _infoFont, _origin, _typographicFormat)
             _chartGraphics.DrawString(bottomCapabilities(k)._label, _infoFont, _textBrush, CSng(cellLeft + (cellWidth - textSize.Width) / 2), cellTop - textSize.Height + rowHeight)
             _textBrush.Color = savedColor
@@ -869,8 +869,8 @@ Friend NotInheritable Class MainForm
     ''' </summary>
     Private Sub MainForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Text = My.Resources.StrThisIsWaiting & _
-            AppInfo.aih.ToString & My.Resources.Exclamation
-        AppHost.agw().ahe().Icon = Me.Icon
+            AppInfo.BuildNumber.ToString & My.Resources.Exclamation
+        AppHost.Instance().ErrorReportWindow().Icon = Me.Icon
         TimerLoad.Enabled = True
         Me.Enabled = False
 
@@ -883,7 +883,7 @@ Friend NotInheritable Class MainForm
 
         ' Disabled first so this tick runs only once.
         TimerLoad.Enabled = False
-        AppHost.agw().ahg().Hide()
+        AppHost.Instance().SplashWindow().Hide()
         LoadDevices()
         Me.Enabled = True
         Me.BringToFront()
@@ -990,7 +990,7 @@ Friend NotInheritable Class MainForm
     End Sub
 
     Private Sub BtnHome_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnHome.Click
-        SetupHelper.nc(Me, My.Resources.ClosingDq)
+        SetupHelper.OpenAddress(Me, My.Resources.ClosingDq)
     End Sub
 
 End Class

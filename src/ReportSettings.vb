@@ -6,22 +6,22 @@ Friend Module ReportSettings
    Private email As String = Nothing
    Private lastError As Exception
 
-   Friend Sub hm(ByVal name As String)
+   Friend Sub SetAppName(ByVal name As String)
       appName = name
    End Sub
 
-   Friend Sub ho(ByVal reportLevel As String)
+   Friend Sub SetLevel(ByVal reportLevel As String)
       level = CInt(reportLevel)
    End Sub
 
-   Friend Sub hg(ByVal buildNumber As String)
+   Friend Sub SetBuild(ByVal buildNumber As String)
       build = buildNumber
    End Sub
    '-----------------------------
    ''' <summary>
    ''' Shows ErrorReportForm for an unhandled error, on the window's thread or on any other.
    ''' </summary>
-   Friend Sub ij()
+   Friend Sub InstallHandlers()
       Application.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException)
       AddHandler Application.ThreadException, AddressOf OnThreadException
       AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf OnUnhandledException
@@ -47,7 +47,7 @@ Friend Module ReportSettings
 
       lastError = ex
       email = Nothing
-      If AppHost.agw().ahe().ShowDialog() <> DialogResult.OK Then
+      If AppHost.Instance().ErrorReportWindow().ShowDialog() <> DialogResult.OK Then
          Exit Sub
       End If
 
@@ -61,37 +61,37 @@ Friend Module ReportSettings
       DebugLog.LogList(entries, "Error report")
    End Sub
    '-----------------------------
-   Friend Function gx() As String
+   Friend Function GetErrorMessage() As String
       Return lastError.Message
    End Function
 
-   Friend Function gr() As String
+   Friend Function GetAppName() As String
       Return appName
    End Function
 
    ''' <summary>
    ''' Level 2 and up offers sending the report.
    ''' </summary>
-   Friend Function gt() As Boolean
+   Friend Function OffersSending() As Boolean
       Return level >= 2
    End Function
 
    ''' <summary>
    ''' Level 3 and up also asks for an email address.
    ''' </summary>
-   Friend Function gh() As Boolean
+   Friend Function AsksEmail() As Boolean
       Return level >= 3
    End Function
 
-   Friend Function gp() As String
+   Friend Function GetSendText() As String
       Return "Send this report to help make " & appName & " better."
    End Function
 
-   Friend Function gj() As String
+   Friend Function GetEmailText() As String
       Return "Your email address, if you want an answer:"
    End Function
 
-   Friend Sub gg(ByVal address As String)
+   Friend Sub SetEmail(ByVal address As String)
       email = address
    End Sub
 

@@ -2,21 +2,21 @@ Friend Module SetupHelper
 
    Private sizeUnits() As String
 
-   Friend Sub ne()
+   Friend Sub InitializeUnits()
       sizeUnits = New String() {"bytes", "KB", "MB", "GB", "TB", "PB"}
    End Sub
    '-----------------------------
    ''' <summary>
    ''' Keeps the windows alive while a caller waits.
    ''' </summary>
-   Friend Sub mm()
+   Friend Sub DoEvents()
       Application.DoEvents()
    End Sub
    '-----------------------------
    ''' <summary>
    ''' A size as text, in steps of 1024: 1536 gives "1.5 KB".
    ''' </summary>
-   Friend Function na(ByVal bytes As Long) As String
+   Friend Function FormatSize(ByVal bytes As Long) As String
       Dim size As Double = bytes
       Dim unit As Integer = 0
       While size >= 1024 And unit < sizeUnits.Length - 1
@@ -31,7 +31,7 @@ Friend Module SetupHelper
    ''' Opens address with the system's opener (xdg-open on Unix, where Mono's shell does not
    ''' open addresses); a failure is shown to the owner.
    ''' </summary>
-   Friend Sub nc(ByVal owner As IWin32Window, ByVal address As String)
+   Friend Sub OpenAddress(ByVal owner As IWin32Window, ByVal address As String)
       Try
          If Environment.OSVersion.Platform = PlatformID.Unix Then
             Process.Start("xdg-open", address)

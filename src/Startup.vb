@@ -5,15 +5,15 @@ Friend Module Startup
       Dim appTitle As String = StringTable.GetString(-1594166669)
       Application.EnableVisualStyles()
 
-      ReportSettings.hm(StringTable.GetString(-1594166682))
-      ReportSettings.ho(CStr(3))
-      Dim buildNumber As Integer = AppInfo.aih()
-      ReportSettings.hg(buildNumber.ToString())
-      ReportSettings.ij()
+      ReportSettings.SetAppName(StringTable.GetString(-1594166682))
+      ReportSettings.SetLevel(CStr(3))
+      Dim buildNumber As Integer = AppInfo.BuildNumber()
+      ReportSettings.SetBuild(buildNumber.ToString())
+      ReportSettings.InstallHandlers()
 
-      AppHost.agw().ahg().TopMost = True
+      AppHost.Instance().SplashWindow().TopMost = True
       Dim startTime As Date = Now
-      AppHost.agw().ahg().Show()
+      AppHost.Instance().SplashWindow().Show()
 
       AppStartup.InitializeServices()
 
@@ -26,7 +26,7 @@ Friend Module Startup
          elapsed = currentTime.Subtract(startTime)
       Loop Until elapsed.TotalSeconds >= 2
 
-      AppHost.agw().ahf().ShowDialog()
+      AppHost.Instance().MainWindow().ShowDialog()
       AppStartup.ShutdownServices()
       Application.Exit()
    End Sub

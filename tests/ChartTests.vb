@@ -44,7 +44,7 @@ Public Class ChartTests
    ''' histogram values for the keys 1, 2, 3… ms.
    ''' </summary>
    Private Shared Function Render(ByVal flags As DiskCapabilities, ByVal values() As Double) As Bitmap
-      DiskBenchmark.Target = New AppServices.DiskItem With {.[to] = "\\.\PhysicalDrive0", .tw = 409600, .tm = flags}
+      DiskBenchmark.Target = New AppServices.DiskItem With {.DevicePath = "\\.\PhysicalDrive0", .Length = 409600, .Capabilities = flags}
       DiskBenchmark.Reset()
       For k As Integer = 0 To values.Length - 1
          DiskBenchmark.Histogram.Add(k + 1, values(k))

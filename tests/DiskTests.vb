@@ -82,8 +82,8 @@ Public Class DiskTests
    Public Sub Run_OnAnImageShorterThanItsIdentify_ThrowsTheReadError()
       Dim disks As New TestDisks()
       disks.AddDisk(0, TestDisks.Identify(8192, "Short Disk", "SHORT-1"), New Byte(4095) {})
-      DiskRegistry.aim(True)
-      DiskBenchmark.Target = DiskRegistry.ail(0)
+      DiskRegistry.Scan(True)
+      DiskBenchmark.Target = DiskRegistry.Disks(0)
       DiskBenchmark.Reset()
 
       Assert.Throws(Of IOException)(AddressOf DiskBenchmark.Run)

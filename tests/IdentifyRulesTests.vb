@@ -6,8 +6,8 @@ Public Class IdentifyRulesTests
    Private Shared Function Scan(ByVal block() As Byte) As DiskRecord
       Dim disks As New TestDisks()
       disks.AddDisk(0, block, New Byte(511) {})
-      DiskRegistry.aim(True)
-      Return DiskRegistry.ail(0)
+      DiskRegistry.Scan(True)
+      Return DiskRegistry.Disks(0)
    End Function
 
    <Fact>
@@ -16,13 +16,13 @@ Public Class IdentifyRulesTests
       TestDisks.SetWord(block, 60, &HFFFF)
       TestDisks.SetWord(block, 61, &HFFF)
       Dim record As DiskRecord = Scan(block)
-      Assert.Equal(&H123456789L, record.th)
+      Assert.Equal(&H123456789L, record.SectorCount)
       Assert.Equal(&H123456789L * 512, record.GetLength())
 
       TestDisks.SetWord(block, 83, 0)
       record = Scan(block)
-      Assert.Equal(&HFFFFFFFL, record.th)
-      Assert.Equal(CType(0, DiskCapabilities), record.tm)
+      Assert.Equal(&HFFFFFFFL, record.SectorCount)
+      Assert.Equal(CType(0, DiskCapabilities), record.Capabilities)
    End Sub
 
    <Fact>
@@ -30,9 +30,9 @@ Public Class IdentifyRulesTests
       Dim block() As Byte = TestDisks.Identify(8, "WDC WD10EZEX", "WD-1234567")
       TestDisks.SetWord(block, 3, 15)
       Dim record As DiskRecord = Scan(block)
-      Assert.Equal("WDC WD10EZEX", record.yv)
-      Assert.Equal("WD-1234567", record.tp)
-      Assert.Equal(15, record.tg)
+      Assert.Equal("WDC WD10EZEX", record.Model)
+      Assert.Equal("WD-1234567", record.SerialNumber)
+      Assert.Equal(15, record.Heads)
    End Sub
 
    <Fact>
@@ -47,7 +47,7 @@ Public Class IdentifyRulesTests
          Dim block() As Byte = TestDisks.Identify(8, "M", "S")
          Dim word As Integer = flags(k, 1)
          TestDisks.SetWord(block, word, (block(2 * word) Or (CInt(block(2 * word + 1)) << 8)) Or (1 << flags(k, 2)))
-         Assert.Equal(DiskCapabilities.Lba48 Or CType(flags(k, 0), DiskCapabilities), Scan(block).tm)
+         Assert.Equal(DiskCapabilities.Lba48 Or CType(flags(k, 0), DiskCapabilities), Scan(block).Capabilities)
       Next
    End Sub
 

@@ -89,7 +89,7 @@ Public Class JobTests
                     Assert.Contains("Error: worker failed", lines)
                     Assert.Contains("Name: " & StringTable.GetString(-1594166682), lines)
                     Assert.Contains("Level: 3", lines)
-                    Assert.Contains("Build: " & AppInfo.aih(), lines)
+                    Assert.Contains("Build: " & AppInfo.BuildNumber(), lines)
                  End Using
               End Sub)
    End Sub
@@ -103,10 +103,10 @@ Public Class JobTests
       Gui.Run(Sub()
                  Using log As New TestLog()
                     For Each level As Integer In New Integer() {1, 2, 3}
-                       ReportSettings.ho(level.ToString())
+                       ReportSettings.SetLevel(level.ToString())
                        Dim shown As Boolean() = Nothing
                        Using answering As Windows.Forms.Timer = Gui.Every(200, Sub()
-                                                                                Dim dialog As ErrorReportForm = AppHost.agw().ahe()
+                                                                                Dim dialog As ErrorReportForm = AppHost.Instance().ErrorReportWindow()
                                                                                 If dialog.Visible Then shown = New Boolean() {dialog.SendReportCheckBox.Visible, dialog.UserEmailTextBox.Visible}
                                                                                 Answer(True, Nothing)
                                                                              End Sub)
@@ -137,7 +137,7 @@ Public Class JobTests
    ''' email, then presses OK.
    ''' </summary>
    Private Shared Sub Answer(ByVal send As Boolean, ByVal email As String)
-      Dim dialog As ErrorReportForm = AppHost.agw().ahe()
+      Dim dialog As ErrorReportForm = AppHost.Instance().ErrorReportWindow()
       If Not dialog.Visible Then Return
       dialog.SendReportCheckBox.Checked = send
       If email IsNot Nothing Then dialog.UserEmailTextBox.Text = email

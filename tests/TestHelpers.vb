@@ -12,10 +12,10 @@ Friend Module Gui
       SyncLock work
          If worker Is Nothing Then
             worker = New Thread(Sub()
-                                   ReportSettings.hm(StringTable.GetString(-1594166682))
-                                   ReportSettings.ho(CStr(3))
-                                   ReportSettings.hg(AppInfo.aih().ToString())
-                                   ReportSettings.ij()
+                                   ReportSettings.SetAppName(StringTable.GetString(-1594166682))
+                                   ReportSettings.SetLevel(CStr(3))
+                                   ReportSettings.SetBuild(AppInfo.BuildNumber().ToString())
+                                   ReportSettings.InstallHandlers()
                                    AppStartup.InitializeServices()
                                    For Each item As Action In work.GetConsumingEnumerable()
                                       item()

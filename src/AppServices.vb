@@ -31,10 +31,10 @@ Friend Module AppServices
       End Function
       '-----------------------------
       ''' <summary>
-      ''' Reads count bytes at offset into buffer, or into a scratch buffer when it is Nothing. The
-      ''' device is never changed; a short read throws.
+      ''' Reads count bytes at offset into buffer, or into a scratch buffer when it is Nothing. A
+      ''' short read throws.
       ''' </summary>
-      Friend Sub Write(ByVal offset As Long, ByVal count As Integer, ByVal buffer() As Byte)
+      Friend Sub Read(ByVal offset As Long, ByVal count As Integer, ByVal buffer() As Byte)
          If buffer Is Nothing Then
             buffer = New Byte(count - 1) {}
          End If

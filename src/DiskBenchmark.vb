@@ -9,28 +9,28 @@ Module DiskBenchmark
     Friend ReadSpeedsByOffset As New SortedList(Of Double, Double)
     Friend Histogram As New SortedList(Of Double, Double)
     Friend Throughput As Double = 0.0
-    Private lines As Integer = 20032
-    Private MultiThreadedFiles(31) As AppServices.DiskItem
+    Private accessCount As Integer = 20032
+    Private ThreadItems(31) As AppServices.DiskItem
 
     Friend Sub Run()
-        ' Order matters: MeasureMemoryLatency sets lines, which MeasureMemoryPerf splits across
-        ' its 32 threads and divides by for Throughput.
-        MeasureMemoryLatency()
-        MeasureMemoryPerf()
-        MeasureCacheAssociativity()
+        ' Order matters: MeasureAccessTimes sets accessCount, which MeasureParallelReads splits
+        ' across its 32 threads and divides by for Throughput.
+        MeasureAccessTimes()
+        MeasureParallelReads()
+        MeasureReadSpeeds()
     End Sub
 
-    Private Sub MeasureMemoryPerf()
+    Private Sub MeasureParallelReads()
         Bootstrap.GetClockFrequency()
         Dim Threads(31) As Thread
 
         For i As Int32 = 0 To 31
-            Threads(i) = New Thread(AddressOf ThreadedWriteOneCacheLine)
+            Threads(i) = New Thread(AddressOf ThreadedRandomReads)
             Try
-                MultiThreadedFiles(i) = CType(StreamOpener.Open(Target.Clone()), AppServices.DiskItem)
+                ThreadItems(i) = StreamOpener.Open(Target.Clone())
             Catch ex As Exception
                 For j As Int32 = 0 To i - 1
-                    MultiThreadedFiles(j).Dispose()
+                    ThreadItems(j).Dispose()
                 Next
                 MessageBox.Show(StringTable.GetString(-1594171100), StringTable.GetString(-1594171112), MessageBoxButtons.OK, MessageBoxIcon.Hand)
                 Return
@@ -46,7 +46,7 @@ Module DiskBenchmark
                 Threads(i).Join()
             Next
             Dim d2 As Double = Bootstrap.GetTicks()
-            Throughput = lines / (d2 - d1) * 1000.0
+            Throughput = accessCount / (d2 - d1) * 1000.0
         Catch exAbort As ThreadAbortException
             For i As Int32 = 0 To 31
                 Threads(i).Abort()
@@ -55,22 +55,21 @@ Module DiskBenchmark
         Finally
             ' This runs after Join or abort, so no worker still uses a handle when it is disposed.
             For i As Int32 = 0 To 31
-                MultiThreadedFiles(i).Dispose()
+                ThreadItems(i).Dispose()
             Next
         End Try
     End Sub
 
-    Private Sub ThreadedWriteOneCacheLine(ByVal ThreadNumber As Integer)
-        ' Write a fixed amount of data; we can compute throughput because we're
+    Private Sub ThreadedRandomReads(ByVal ThreadNumber As Integer)
+        ' Read a fixed amount of data; we can compute throughput because we're
         ' tracking elapsed times.
-        For i As Int32 = 1 To lines \ 32
+        For i As Int32 = 1 To accessCount \ 32
             Dim l = OffsetConverter.RandomOffset(Target.GetLength())
-            Dim x = AppServices.Random
-            MultiThreadedFiles(ThreadNumber).Write(l, 1, Nothing)
+            ThreadItems(ThreadNumber).Read(l, 1, Nothing)
             SyncLock SyncRoot
-                ' Each thread does lines \ 32 steps, and lines is a multiple of 32, so WorkDone
-                ' sums to 1.0 over all threads.
-                WorkDone += 1.0 / lines
+                ' Each thread does accessCount \ 32 steps, and accessCount is a multiple of 32, so
+                ' WorkDone sums to 1.0 over all threads.
+                WorkDone += 1.0 / accessCount
             End SyncLock
         Next
     End Sub
@@ -85,31 +84,30 @@ Module DiskBenchmark
         End SyncLock
 
         SyncLock SyncRoot
-            Progress = Nothing
-            WorkDone = Nothing
-            Throughput = Nothing
+            Progress = 0.0
+            WorkDone = 0.0
+            Throughput = 0.0
         End SyncLock
     End Sub
 
-    Private Sub MeasureMemoryLatency()
+    Private Sub MeasureAccessTimes()
         Bootstrap.GetClockFrequency()
         Dim readTimes As New List(Of Double)
-        lines = 20032
+        accessCount = 20032
         Dim numAccesses As Int32 = 0
         Dim dStart As Double = Bootstrap.GetTicks()
-        For i As Int32 = 0 To lines - 1
+        For i As Int32 = 0 To accessCount - 1
             numAccesses += 1
 
             Dim l = OffsetConverter.RandomOffset(Target.GetLength())
-            Dim e = AppServices.Random
             Dim dStartRead As Double = Bootstrap.GetTicks()
-            Target.Write(l, 1, Nothing)
+            Target.Read(l, 1, Nothing)
             Dim dEndRead As Double = Bootstrap.GetTicks()
             readTimes.Add(dEndRead - dStartRead)
             SyncLock SyncRoot
                 ' Progress follows whichever is further along, the access count or the 60 * 1000
                 ' tick time budget.
-                Progress = Math.Max(CDbl(i) / lines, (dEndRead - dStart) / (60 * 1000))
+                Progress = Math.Max(CDbl(i) / accessCount, (dEndRead - dStart) / (60 * 1000))
             End SyncLock
             If (dEndRead - dStart) > (60 * 1000) Then
                 Exit For
@@ -120,8 +118,8 @@ Module DiskBenchmark
         ' Round the access count down to a multiple of 32 so each of the 32 threads gets an equal
         ' share; for example, 1000 accesses before the 60 * 1000 tick cutoff gives 992, or 31 per
         ' thread.
-        lines = numAccesses \ 32
-        lines = lines * 32
+        accessCount = numAccesses \ 32
+        accessCount = accessCount * 32
 
         ' Now filter out outliers.
         Dim dAvg As Double = 0.0
@@ -160,9 +158,8 @@ Module DiskBenchmark
             dAvg += d
         Next
         dAvg /= readTimes.Count
-        ' Despite its name, this is the full range dMax - dMin, so the 20 bins cover exactly dMin
-        ' to dMax.
-        Dim dStdDev As Double = dMax - dMin
+        ' The full range dMax - dMin, so the 20 bins cover exactly dMin to dMax.
+        Dim dRange As Double = dMax - dMin
 
         DebugLog.LogFormatted(StringTable.GetString(-1594171212), dMin, dMax, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
@@ -171,7 +168,7 @@ Module DiskBenchmark
         Dim latencyDistributions(StepCount - 1) As Int32
         Dim latencyFractions(StepCount - 1) As Double
         Dim maxLatency As Int32 = 0
-        Dim dStep As Double = dStdDev / StepCount
+        Dim dStep As Double = dRange / StepCount
         ' If every sample took the same time, dStep would be zero and the bin index would divide
         ' by it.
         Trace.Assert(dStep > 0.000001, StringTable.GetString(-1594171245))
@@ -200,7 +197,7 @@ Module DiskBenchmark
         End SyncLock
     End Sub
 
-    Private Sub MeasureCacheAssociativity()
+    Private Sub MeasureReadSpeeds()
         ' Ten 4096-byte blocks per whole GiB, with at least 10; a 4 GiB target times 40 blocks per
         ' sample.
         Dim testSpan As Int64 = Math.Max(10L, 10L * (Target.GetLength() \ &H40000000L))
@@ -216,11 +213,11 @@ Module DiskBenchmark
             Dim iLast As Int64 = iOffset
             If iOffset > 0 Then
                 ' This touch happens before d1, so it is not timed.
-                Target.Write(iOffset - 1, 1, Nothing)
+                Target.Read(iOffset - 1, 1, Nothing)
             End If
             Dim d1 As Double = Bootstrap.GetTicks()
             For i As Int64 = 0 To testSpan - 1
-                Target.Write(iOffset, &H1000, Nothing)
+                Target.Read(iOffset, &H1000, Nothing)
                 iOffset += &H1000
             Next
             Dim d2 As Double = Bootstrap.GetTicks()

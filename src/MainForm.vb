@@ -7,7 +7,7 @@ Imports AppServices
 Friend NotInheritable Class MainForm
 
     Private _devices As New List(Of DiskItem)
-    Private _fontName As String = My.Resources.FontFamily.TYPE_1.ToString
+    Private _fontName As String = My.Resources.ChartFontFamily
     Private _framePen As New Pen(Color.FromArgb(100, 100, 100), 1)
     Private _gridPen As New Pen(Color.FromArgb(210, 210, 210), 1)
     Private _speedPen As New Pen(Color.FromArgb(0, 0, 100), 1)
@@ -20,8 +20,8 @@ Friend NotInheritable Class MainForm
     ''' </summary>
     Private _labelFont As New Font(_fontName, 15, GraphicsUnit.Pixel)
     Private _labelBaseFont As New Font(_fontName, 15, GraphicsUnit.Pixel)
-    Private _messageFont As New Font(My.Resources.FontFamily.TYPE_1.ToString, 25, GraphicsUnit.Pixel)
-    Private _statusFont As New Font(My.Resources.FontFamily.TYPE_1.ToString, 25, GraphicsUnit.Pixel)
+    Private _messageFont As New Font(My.Resources.ChartFontFamily, 25, GraphicsUnit.Pixel)
+    Private _statusFont As New Font(My.Resources.ChartFontFamily, 25, GraphicsUnit.Pixel)
     Private _peakPen As New Pen(Color.Red, 1)
     Private _infoFont As New Font(_fontName, 50, GraphicsUnit.Pixel)
     Private _infoBaseFont As New Font(_fontName, 50, GraphicsUnit.Pixel)
@@ -279,7 +279,7 @@ Friend NotInheritable Class MainForm
             .DashStyle = DashStyle.Solid
         End With
 
-        Dim timeAxisLabel As String = My.Resources.AxisTime
+        Dim positionAxisLabel As String = My.Resources.AxisPosition
         Dim maxOffset As Single = 0
         For Each entry As KeyValuePair(Of Double, Double) In readSpeeds
             maxOffset = Math.Max(maxOffset, entry.Key)
@@ -292,7 +292,7 @@ Friend NotInheritable Class MainForm
         ' Large ranges are divided by 1024, both the keys and the range, and the label switches to
         ' match. Example: 40960 becomes 40.
         If maxOffset > 20000 Then
-            timeAxisLabel = My.Resources.AxisTimeK
+            positionAxisLabel = My.Resources.AxisPositionK
             Dim scaled As New SortedList(Of Double, Double)
 
             For Each entry As KeyValuePair(Of Double, Double) In readSpeeds
@@ -350,17 +350,17 @@ Friend NotInheritable Class MainForm
         infoText = infoText.Trim
 
         Dim speedText As String = String.Format( _
-            My.Resources.SeekTimeString, _
+            My.Resources.AccessRatesString, _
             accessRate, DiskBenchmark.Throughput)
 
         If DiskBenchmark.Throughput = 0 Or accessRate = 0 Then
-            speedText = My.Resources.NoIdleTime
+            speedText = My.Resources.ParallelReadsText
 
             SyncLock DiskBenchmark.SyncRoot
                 If DiskBenchmark.WorkDone > 0 Then
 
                     ' show percentage
-                    speedText = String.Format(My.Resources.ExtraPercentage, DiskBenchmark.WorkDone * 100)
+                    speedText = String.Format(My.Resources.ParallelReadsPercentage, DiskBenchmark.WorkDone * 100)
                 End If
             End SyncLock
         End If
@@ -541,8 +541,8 @@ Friend NotInheritable Class MainForm
 
         End If
 
-        textSize = _chartGraphics.MeasureString(My.Resources.AxisTemperature, _labelFont)
-        _chartGraphics.DrawString(My.Resources.AxisTemperature, _labelFont, _textBrush, textWidth, _
+        textSize = _chartGraphics.MeasureString(My.Resources.AxisReadSpeed, _labelFont)
+        _chartGraphics.DrawString(My.Resources.AxisReadSpeed, _labelFont, _textBrush, textWidth, _
             textHeight - textSize.Height - 1)
 
 
@@ -590,8 +590,8 @@ Friend NotInheritable Class MainForm
             _chartGraphics.DrawString(tickLabel.Value, _labelFont, _textBrush, tickLeft, tickTop)
         Next
 
-        textSize = _chartGraphics.MeasureString(timeAxisLabel, _labelFont)
-        _chartGraphics.DrawString(timeAxisLabel, _labelFont, _textBrush, plotLeft + plotWidth, plotBase - textSize.Height - 1)
+        textSize = _chartGraphics.MeasureString(positionAxisLabel, _labelFont)
+        _chartGraphics.DrawString(positionAxisLabel, _labelFont, _textBrush, plotLeft + plotWidth, plotBase - textSize.Height - 1)
 
 
         ' Segments join neighbouring keys in sorted order, so the line runs left to right. With
@@ -645,8 +645,8 @@ Friend NotInheritable Class MainForm
             Dim markerValues() As Single = {minValue, maxValue}
 
             Dim markerTexts() As String = { _
-                My.Resources.MinimumTemperature & minValue.ToString(My.Resources.OneDecimalF).ToString & My.Resources.RightBracket, _
-                My.Resources.MaximumTemperature & maxValue.ToString(My.Resources.OneDecimalF).ToString & My.Resources.RightBracket}
+                My.Resources.MinimumSpeed & minValue.ToString(My.Resources.OneDecimalF).ToString & My.Resources.RightBracket, _
+                My.Resources.MaximumSpeed & maxValue.ToString(My.Resources.OneDecimalF).ToString & My.Resources.RightBracket}
             Dim markerHalf As Single = plotWidth / 100
 
             For k As Integer = LBound(markerKeys, 1) To UBound(markerKeys, 1)
@@ -682,12 +682,12 @@ Friend NotInheritable Class MainForm
         ' Until all 20 buckets exist, only the status text is drawn here, and the method returns
         ' before the histogram and its markers.
         If histogram.Count <> 20 Then
-            Dim statusText As String = My.Resources.CpuUsageText
+            Dim statusText As String = My.Resources.AccessTimesText
             SyncLock DiskBenchmark.SyncRoot
                 If DiskBenchmark.Progress > 0 Then
 
                     ' show percentage
-                    statusText = String.Format(My.Resources.CpuUsagePercentage, DiskBenchmark.Progress * 100)
+                    statusText = String.Format(My.Resources.AccessTimesPercentage, DiskBenchmark.Progress * 100)
                 End If
             End SyncLock
 
@@ -768,13 +768,13 @@ Friend NotInheritable Class MainForm
             ' The mean marker uses the dashed pen; the min and max markers use the solid _peakPen.
             _chartGraphics.DrawLine(IIf(k = 1, _markerPen, _peakPen), markerXs(k), histBase + 7, markerXs(k), markerYs(k))
             textSize = _chartGraphics.MeasureString(tickLabels(k), _labelFont)
-            tickLabels(k) &= My.Resources.SecondsLetter
+            tickLabels(k) &= My.Resources.MillisecondsUnit
             _chartGraphics.DrawString(tickLabels(k), _labelFont, _textBrush, markerXs(k) - textSize.Width / 2, histBase + 3)
         Next k
 
         Dim verticalFormat As New StringFormat(StringFormatFlags.DirectionVertical)
-        textSize = _chartGraphics.MeasureString(My.Resources.AxisTemperature, _labelFont, New PointF, verticalFormat)
-        _chartGraphics.DrawString(My.Resources.AxisTemperature, _labelFont, _textBrush, markerXs(1), histBase - 3 - textSize.Height, verticalFormat)
+        textSize = _chartGraphics.MeasureString(My.Resources.AxisReadSpeed, _labelFont, New PointF, verticalFormat)
+        _chartGraphics.DrawString(My.Resources.AxisReadSpeed, _labelFont, _textBrush, markerXs(1), histBase - 3 - textSize.Height, verticalFormat)
 
         ' The first bucket with the highest count wins ties.
         Dim peakKey As Single = 0
@@ -794,7 +794,7 @@ Friend NotInheritable Class MainForm
         _chartGraphics.DrawLine(_peakPen, peakKey, peakValue - 7, peakKey, peakValue + 7)
 
         textSize = _chartGraphics.MeasureString(peakText, _labelFont)
-        _chartGraphics.DrawString(peakText & My.Resources.SecondsLetter, _labelFont, _textBrush, peakKey - textSize.Width / 2, peakValue - 1 - 3 - textSize.Height)
+        _chartGraphics.DrawString(peakText & My.Resources.MillisecondsUnit, _labelFont, _textBrush, peakKey - textSize.Width / 2, peakValue - 1 - 3 - textSize.Height)
     End Sub
 
     ''' <summary>
@@ -868,8 +868,8 @@ Friend NotInheritable Class MainForm
     ''' disabled until loading finishes.
     ''' </summary>
     Private Sub MainForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Me.Text = My.Resources.StrThisIsWaiting & _
-            AppInfo.BuildNumber.ToString & My.Resources.Exclamation
+        Me.Text = My.Resources.StrTitle & _
+            AppInfo.BuildNumber.ToString & My.Resources.StrTitleEnd
         AppHost.Instance().ErrorReportWindow().Icon = Me.Icon
         TimerLoad.Enabled = True
         Me.Enabled = False
@@ -990,7 +990,7 @@ Friend NotInheritable Class MainForm
     End Sub
 
     Private Sub BtnHome_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnHome.Click
-        SetupHelper.OpenAddress(Me, My.Resources.ClosingDq)
+        SetupHelper.OpenAddress(Me, My.Resources.HomePage)
     End Sub
 
 End Class

@@ -56,7 +56,7 @@ Public Class JobTests
          Do Until File.Exists(opened) OrElse Now > deadline
             Thread.Sleep(100)
          Loop
-         Assert.Equal(My.Resources.ClosingDq, File.ReadAllText(opened).Trim())
+         Assert.Equal(My.Resources.HomePage, File.ReadAllText(opened).Trim())
       Finally
          Environment.SetEnvironmentVariable("PATH", searchPath)
       End Try

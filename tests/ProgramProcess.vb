@@ -27,7 +27,7 @@ Friend Module ProgramProcess
          ' first tick of TimerLoad, which the log shows as the second IDENTIFY dump.
          Do Until Now > deadline OrElse (window <> IntPtr.Zero AndAlso Dumps(logPath) >= 2)
             Threading.Thread.Sleep(200)
-            window = FindWindow(My.Resources.StrThisIsWaiting)
+            window = FindWindow(My.Resources.StrTitle)
          Loop
          Threading.Thread.Sleep(500)
          SendClose(window)

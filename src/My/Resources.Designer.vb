@@ -57,27 +57,27 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized string similar to Read speed.
         '''</summary>
-        Friend ReadOnly Property AxisTemperature() As String
+        Friend ReadOnly Property AxisReadSpeed() As String
             Get
-                Return ResourceManager.GetString("AxisTemperature", resourceCulture)
+                Return ResourceManager.GetString("AxisReadSpeed", resourceCulture)
             End Get
         End Property
 
         '''<summary>
         '''  Looks up a localized string similar to Position (2 KB).
         '''</summary>
-        Friend ReadOnly Property AxisTime() As String
+        Friend ReadOnly Property AxisPosition() As String
             Get
-                Return ResourceManager.GetString("AxisTime", resourceCulture)
+                Return ResourceManager.GetString("AxisPosition", resourceCulture)
             End Get
         End Property
 
         '''<summary>
         '''  Looks up a localized string similar to Position (2 MB).
         '''</summary>
-        Friend ReadOnly Property AxisTimeK() As String
+        Friend ReadOnly Property AxisPositionK() As String
             Get
-                Return ResourceManager.GetString("AxisTimeK", resourceCulture)
+                Return ResourceManager.GetString("AxisPositionK", resourceCulture)
             End Get
         End Property
 
@@ -93,45 +93,45 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized string similar to https://www.example.com/.
         '''</summary>
-        Friend ReadOnly Property ClosingDq() As String
+        Friend ReadOnly Property HomePage() As String
             Get
-                Return ResourceManager.GetString("ClosingDq", resourceCulture)
+                Return ResourceManager.GetString("HomePage", resourceCulture)
             End Get
         End Property
 
         '''<summary>
         '''  Looks up a localized string similar to Access times: {0:0}%.
         '''</summary>
-        Friend ReadOnly Property CpuUsagePercentage() As String
+        Friend ReadOnly Property AccessTimesPercentage() As String
             Get
-                Return ResourceManager.GetString("CpuUsagePercentage", resourceCulture)
+                Return ResourceManager.GetString("AccessTimesPercentage", resourceCulture)
             End Get
         End Property
 
         '''<summary>
         '''  Looks up a localized string similar to Measuring access times....
         '''</summary>
-        Friend ReadOnly Property CpuUsageText() As String
+        Friend ReadOnly Property AccessTimesText() As String
             Get
-                Return ResourceManager.GetString("CpuUsageText", resourceCulture)
+                Return ResourceManager.GetString("AccessTimesText", resourceCulture)
             End Get
         End Property
 
         '''<summary>
         '''  Looks up a localized string similar to ).
         '''</summary>
-        Friend ReadOnly Property Exclamation() As String
+        Friend ReadOnly Property StrTitleEnd() As String
             Get
-                Return ResourceManager.GetString("Exclamation", resourceCulture)
+                Return ResourceManager.GetString("StrTitleEnd", resourceCulture)
             End Get
         End Property
 
         '''<summary>
         '''  Looks up a localized string similar to Parallel reads: {0:0}%.
         '''</summary>
-        Friend ReadOnly Property ExtraPercentage() As String
+        Friend ReadOnly Property ParallelReadsPercentage() As String
             Get
-                Return ResourceManager.GetString("ExtraPercentage", resourceCulture)
+                Return ResourceManager.GetString("ParallelReadsPercentage", resourceCulture)
             End Get
         End Property
 
@@ -318,27 +318,27 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized string similar to max (.
         '''</summary>
-        Friend ReadOnly Property MaximumTemperature() As String
+        Friend ReadOnly Property MaximumSpeed() As String
             Get
-                Return ResourceManager.GetString("MaximumTemperature", resourceCulture)
+                Return ResourceManager.GetString("MaximumSpeed", resourceCulture)
             End Get
         End Property
 
         '''<summary>
         '''  Looks up a localized string similar to min (.
         '''</summary>
-        Friend ReadOnly Property MinimumTemperature() As String
+        Friend ReadOnly Property MinimumSpeed() As String
             Get
-                Return ResourceManager.GetString("MinimumTemperature", resourceCulture)
+                Return ResourceManager.GetString("MinimumSpeed", resourceCulture)
             End Get
         End Property
 
         '''<summary>
         '''  Looks up a localized string similar to Waiting for the parallel reads....
         '''</summary>
-        Friend ReadOnly Property NoIdleTime() As String
+        Friend ReadOnly Property ParallelReadsText() As String
             Get
-                Return ResourceManager.GetString("NoIdleTime", resourceCulture)
+                Return ResourceManager.GetString("ParallelReadsText", resourceCulture)
             End Get
         End Property
 
@@ -363,18 +363,18 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized string similar to  ms.
         '''</summary>
-        Friend ReadOnly Property SecondsLetter() As String
+        Friend ReadOnly Property MillisecondsUnit() As String
             Get
-                Return ResourceManager.GetString("SecondsLetter", resourceCulture)
+                Return ResourceManager.GetString("MillisecondsUnit", resourceCulture)
             End Get
         End Property
 
         '''<summary>
         '''  Looks up a localized string similar to {0:0} accesses/s, {1:0} parallel accesses/s.
         '''</summary>
-        Friend ReadOnly Property SeekTimeString() As String
+        Friend ReadOnly Property AccessRatesString() As String
             Get
-                Return ResourceManager.GetString("SeekTimeString", resourceCulture)
+                Return ResourceManager.GetString("AccessRatesString", resourceCulture)
             End Get
         End Property
 
@@ -399,24 +399,19 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized string similar to Disk Benchmark (build .
         '''</summary>
-        Friend ReadOnly Property StrThisIsWaiting() As String
+        Friend ReadOnly Property StrTitle() As String
             Get
-                Return ResourceManager.GetString("StrThisIsWaiting", resourceCulture)
+                Return ResourceManager.GetString("StrTitle", resourceCulture)
             End Get
         End Property
 
         '''<summary>
-        '''  The chart font's family name.
+        '''  Looks up a localized string similar to DejaVu Sans.
         '''</summary>
-        Friend NotInheritable Class FontFamily
-            '''<summary>
-            '''  Looks up a localized string similar to DejaVu Sans.
-            '''</summary>
-            Friend Shared ReadOnly Property TYPE_1() As String
-                Get
-                    Return Resources.ResourceManager.GetString("FontFamily.TYPE_1", Resources.Culture)
-                End Get
-            End Property
-        End Class
+        Friend ReadOnly Property ChartFontFamily() As String
+            Get
+                Return ResourceManager.GetString("ChartFontFamily", resourceCulture)
+            End Get
+        End Property
     End Module
 End Namespace

@@ -32,7 +32,7 @@ Partial Class MainForm
         Me.ToolStripSeparator1 = New System.Windows.Forms.ToolStripSeparator
         Me.BtnClipboard = New System.Windows.Forms.ToolStripDropDownButton
         Me.CurrentResolutionMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.X2000PixelsMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.Width475PixelsMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.Width600PixelsMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.Width900PixelsMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.Width1600PixelsMenuItem = New System.Windows.Forms.ToolStripMenuItem
@@ -95,7 +95,7 @@ Partial Class MainForm
         '
         'BtnClipboard
         '
-        Me.BtnClipboard.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.CurrentResolutionMenuItem, Me.X2000PixelsMenuItem, Me.Width600PixelsMenuItem, Me.Width900PixelsMenuItem, Me.Width1600PixelsMenuItem})
+        Me.BtnClipboard.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.CurrentResolutionMenuItem, Me.Width475PixelsMenuItem, Me.Width600PixelsMenuItem, Me.Width900PixelsMenuItem, Me.Width1600PixelsMenuItem})
         Me.BtnClipboard.Enabled = False
         Me.BtnClipboard.Image = CType(resources.GetObject("BtnClipboard.Image"), System.Drawing.Image)
         Me.BtnClipboard.ImageTransparentColor = System.Drawing.Color.Transparent
@@ -110,11 +110,11 @@ Partial Class MainForm
         Me.CurrentResolutionMenuItem.Size = New System.Drawing.Size(165, 22)
         Me.CurrentResolutionMenuItem.Text = "Current resolution"
         '
-        'X2000PixelsMenuItem
+        'Width475PixelsMenuItem
         '
-        Me.X2000PixelsMenuItem.Name = "X2000PixelsToolStripMenuItem"
-        Me.X2000PixelsMenuItem.Size = New System.Drawing.Size(165, 22)
-        Me.X2000PixelsMenuItem.Text = "475x380 pixels"
+        Me.Width475PixelsMenuItem.Name = "Width475PixelsToolStripMenuItem"
+        Me.Width475PixelsMenuItem.Size = New System.Drawing.Size(165, 22)
+        Me.Width475PixelsMenuItem.Text = "475x380 pixels"
         '
         'Width600PixelsMenuItem
         '
@@ -199,7 +199,7 @@ Partial Class MainForm
     Friend WithEvents TimerLoad As System.Windows.Forms.Timer
     Friend WithEvents BtnClipboard As System.Windows.Forms.ToolStripDropDownButton
     Friend WithEvents CurrentResolutionMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents X2000PixelsMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Width475PixelsMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents Width600PixelsMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents Width900PixelsMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents Width1600PixelsMenuItem As System.Windows.Forms.ToolStripMenuItem

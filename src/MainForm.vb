@@ -116,7 +116,6 @@ Friend NotInheritable Class MainForm
         Next
 
         BtnStart.DropDownItems.Clear()
-        Dim dummyList As New ListView
         For k As Integer = 0 To _devices.Count - 1
             BtnStart.DropDownItems.Add( _
                  _devices(k).Title & ","c & SetupHelper.FormatSize(_devices(k).Capacity) & ")", _
@@ -461,11 +460,11 @@ Friend NotInheritable Class MainForm
             ' back after each row so each label starts black.
             If (DiskBenchmark.Target.Capabilities And topCapabilities(k)._capability) = 0 Then _textBrush.Color = Color.FromArgb(180, 180, 180) ' don't show unsupported
             textSize = _chartGraphics.MeasureString(topCapabilities(k)._label, _infoFont, _origin, _typographicFormat)
-            _chartGraphics.DrawString(topCapabilities(k)._label, _infoFont, _textBrush, CSng(cellLeft + (cellWidth - textSize.Width) / 2), cellTop - textSize.Height)
+            _chartGraphics.DrawString(topCapabilities(k)._label, _infoFont, _textBrush, cellLeft + (cellWidth - textSize.Width) / 2, cellTop - textSize.Height)
             _textBrush.Color = savedColor
             If (DiskBenchmark.Target.Capabilities And bottomCapabilities(k)._capability) = 0 Then _textBrush.Color = Color.FromArgb(180, 180, 180) ' don't show unsupported
             textSize = _chartGraphics.MeasureString(bottomCapabilities(k)._label, _infoFont, _origin, _typographicFormat)
-            _chartGraphics.DrawString(bottomCapabilities(k)._label, _infoFont, _textBrush, CSng(cellLeft + (cellWidth - textSize.Width) / 2), cellTop - textSize.Height + rowHeight)
+            _chartGraphics.DrawString(bottomCapabilities(k)._label, _infoFont, _textBrush, cellLeft + (cellWidth - textSize.Width) / 2, cellTop - textSize.Height + rowHeight)
             _textBrush.Color = savedColor
         Next
 
@@ -548,7 +547,7 @@ Friend NotInheritable Class MainForm
 
         ' Example: 730 gets a step of 200 and rounds up to 800, with ticks at 200, 400, 600 and
         ' 800. Another: 2300 gets a step of 200 * 3 = 600 and rounds up to 2400.
-        Dim tickStep As Single = 1 '# seconds
+        Dim tickStep As Single = 1
         If maxOffset < 50 Then
             tickStep = 5
         ElseIf maxOffset < 100 Then
@@ -579,7 +578,7 @@ Friend NotInheritable Class MainForm
         End While
 
         ' Each tick label may use half the gap between ticks.
-        FitFont(_chartGraphics, _labelFont, _labelBaseFont, gridLabels.Values, CSng(xScale * tickStep / 2), _
+        FitFont(_chartGraphics, _labelFont, _labelBaseFont, gridLabels.Values, xScale * tickStep / 2, _
             textHeight - 2)
 
         For Each tickLabel As KeyValuePair(Of Single, String) In gridLabels
@@ -597,10 +596,10 @@ Friend NotInheritable Class MainForm
         ' Segments join neighbouring keys in sorted order, so the line runs left to right. With
         ' fewer than two samples nothing is drawn.
         For k As Integer = 0 To readSpeeds.Count - 2
-            Dim x1 As Single = plotLeft + readSpeeds.Keys(k + 0) * xScale
+            Dim x1 As Single = plotLeft + readSpeeds.Keys(k) * xScale
             Dim x2 As Single = plotLeft + readSpeeds.Keys(k + 1) * xScale
 
-            Dim y1 As Single = plotBase - readSpeeds.Values(k + 0) * yScale
+            Dim y1 As Single = plotBase - readSpeeds.Values(k) * yScale
             Dim y2 As Single = plotBase - readSpeeds.Values(k + 1) * yScale
 
             _chartGraphics.DrawLine(_speedPen, x1, y1, x2, y2)
@@ -645,8 +644,8 @@ Friend NotInheritable Class MainForm
             Dim markerValues() As Single = {minValue, maxValue}
 
             Dim markerTexts() As String = { _
-                My.Resources.MinimumSpeed & minValue.ToString(My.Resources.OneDecimalF).ToString & My.Resources.RightBracket, _
-                My.Resources.MaximumSpeed & maxValue.ToString(My.Resources.OneDecimalF).ToString & My.Resources.RightBracket}
+                My.Resources.MinimumSpeed & minValue.ToString(My.Resources.OneDecimalF) & My.Resources.RightBracket, _
+                My.Resources.MaximumSpeed & maxValue.ToString(My.Resources.OneDecimalF) & My.Resources.RightBracket}
             Dim markerHalf As Single = plotWidth / 100
 
             For k As Integer = LBound(markerKeys, 1) To UBound(markerKeys, 1)
@@ -695,8 +694,8 @@ Friend NotInheritable Class MainForm
 
             textSize = _chartGraphics.MeasureString(statusText, _statusFont, _origin, _typographicFormat)
             _chartGraphics.DrawString(statusText, _statusFont, Brushes.DarkBlue, _
-                CSng((histWidth - textSize.Width) / 2 + histLeft), _
-                CSng(histBase - histHeight / 2 - textSize.Height / 2))
+                (histWidth - textSize.Width) / 2 + histLeft, _
+                histBase - histHeight / 2 - textSize.Height / 2)
 
             Return
         End If
@@ -904,7 +903,7 @@ Friend NotInheritable Class MainForm
         Clipboard.SetImage(image)
     End Sub
 
-    Private Sub X2000PixelsMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles X2000PixelsMenuItem.Click
+    Private Sub Width475PixelsMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Width475PixelsMenuItem.Click
         ' This size matches the base used by DrawChart's scaling, so text units are exactly 15 and
         ' 20 px.
         CopyToClipboard(475, 380)

@@ -10,8 +10,8 @@ Friend Module ReportSettings
       appName = name
    End Sub
 
-   Friend Sub SetLevel(ByVal reportLevel As String)
-      level = CInt(reportLevel)
+   Friend Sub SetLevel(ByVal reportLevel As Integer)
+      level = reportLevel
    End Sub
 
    Friend Sub SetBuild(ByVal buildNumber As String)

@@ -6,7 +6,7 @@ Friend Module Startup
       Application.EnableVisualStyles()
 
       ReportSettings.SetAppName(StringTable.GetString(-1594166682))
-      ReportSettings.SetLevel(CStr(3))
+      ReportSettings.SetLevel(3)
       Dim buildNumber As Integer = AppInfo.BuildNumber()
       ReportSettings.SetBuild(buildNumber.ToString())
       ReportSettings.InstallHandlers()

@@ -103,7 +103,7 @@ Public Class JobTests
       Gui.Run(Sub()
                  Using log As New TestLog()
                     For Each level As Integer In New Integer() {1, 2, 3}
-                       ReportSettings.SetLevel(level.ToString())
+                       ReportSettings.SetLevel(level)
                        Dim shown As Boolean() = Nothing
                        Using answering As Windows.Forms.Timer = Gui.Every(200, Sub()
                                                                                 Dim dialog As ErrorReportForm = AppHost.Instance().ErrorReportWindow()

@@ -13,7 +13,7 @@ Friend Module Gui
          If worker Is Nothing Then
             worker = New Thread(Sub()
                                    ReportSettings.SetAppName(StringTable.GetString(-1594166682))
-                                   ReportSettings.SetLevel(CStr(3))
+                                   ReportSettings.SetLevel(3)
                                    ReportSettings.SetBuild(AppInfo.BuildNumber().ToString())
                                    ReportSettings.InstallHandlers()
                                    AppStartup.InitializeServices()

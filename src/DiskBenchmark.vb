@@ -64,8 +64,8 @@ Module DiskBenchmark
         ' Read a fixed amount of data; we can compute throughput because we're
         ' tracking elapsed times.
         For i As Int32 = 1 To accessCount \ 32
-            Dim l = OffsetConverter.RandomOffset(Target.GetLength())
-            ThreadItems(ThreadNumber).Read(l, 1, Nothing)
+            Dim offset = OffsetConverter.RandomOffset(Target.GetLength())
+            ThreadItems(ThreadNumber).Read(offset, 1, Nothing)
             SyncLock SyncRoot
                 ' Each thread does accessCount \ 32 steps, and accessCount is a multiple of 32, so
                 ' WorkDone sums to 1.0 over all threads.
@@ -99,9 +99,9 @@ Module DiskBenchmark
         For i As Int32 = 0 To accessCount - 1
             numAccesses += 1
 
-            Dim l = OffsetConverter.RandomOffset(Target.GetLength())
+            Dim offset = OffsetConverter.RandomOffset(Target.GetLength())
             Dim dStartRead As Double = Bootstrap.GetTicks()
-            Target.Read(l, 1, Nothing)
+            Target.Read(offset, 1, Nothing)
             Dim dEndRead As Double = Bootstrap.GetTicks()
             readTimes.Add(dEndRead - dStartRead)
             SyncLock SyncRoot

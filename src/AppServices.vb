@@ -8,7 +8,6 @@ Friend Module AppServices
    ''' </summary>
    Friend Class DiskItem
       Friend Title As String = String.Empty
-      Friend Capacity As Long
       Friend DevicePath As String = String.Empty
       Friend SerialNumber As String = String.Empty
       Friend Model As String = String.Empty
@@ -18,6 +17,15 @@ Friend Module AppServices
       Friend Capabilities As DiskCapabilities
       Friend Handle As IO.FileStream = Nothing
 
+      ''' <summary>
+      ''' The size shown beside the title: the device's length in bytes.
+      ''' </summary>
+      Friend ReadOnly Property Capacity() As Long
+         Get
+            Return Length
+         End Get
+      End Property
+      '-----------------------------
       Friend Sub Open()
          Handle = DeviceIo.OpenDevice(DevicePath)
 

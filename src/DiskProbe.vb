@@ -10,7 +10,6 @@ Friend NotInheritable Class DiskProbe
       Open()
 
       Length = Handle.Length
-      Capacity = Length
       Title = driveLetter & ": (" & DevicePath
    End Sub
 

@@ -39,7 +39,6 @@ Friend NotInheritable Class DiskRecord
       End If
 
       Length = SectorCount * 512
-      Capacity = Length
       Title = Model & " (" & DevicePath
    End Sub
    '-----------------------------
